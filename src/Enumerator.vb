@@ -11,29 +11,29 @@ Imports WMPLib
 Public Class Enumerator
     Inherits Script
     Private current_speed As Integer
-    Private min_speed
-    Private max_dist As Integer
+    Private min_speed = 50
+    Private max_dist As Integer = 3000
 
-    Private media_type As String
-    Private sound_folder As String
-    Private WithEvents musicx As WindowsMediaPlayer
+    Private media_type As String = "mp3"
+    Private sound_folder As String = "scripts/"
+    Private WithEvents musicx As New WindowsMediaPlayer
     Private music As Collections.ObjectModel.ReadOnlyCollection(Of String)
-    Private WithEvents ohnox As WindowsMediaPlayer
+    Private WithEvents ohnox As New WindowsMediaPlayer
     Private ohno As Collections.ObjectModel.ReadOnlyCollection(Of String)
-    Private WithEvents deathsx As WindowsMediaPlayer
+    Private WithEvents deathsx As New WindowsMediaPlayer
     Private deaths As Collections.ObjectModel.ReadOnlyCollection(Of String)
-    Private WithEvents almostsx As WindowsMediaPlayer
+    Private WithEvents almostsx As New WindowsMediaPlayer
     Private almosts As Collections.ObjectModel.ReadOnlyCollection(Of String)
-    Private WithEvents disarmedx As WindowsMediaPlayer
+    Private WithEvents disarmedx As New WindowsMediaPlayer
     Private disarmed As Collections.ObjectModel.ReadOnlyCollection(Of String)
-    Private WithEvents enabledx As WindowsMediaPlayer
+    Private WithEvents enabledx As New WindowsMediaPlayer
     Private enabled As Collections.ObjectModel.ReadOnlyCollection(Of String)
     Private got_data As Boolean
     Private shift As Boolean
     Private game_mode_enabled As Boolean
     Private rand_bomb_on_bus As Boolean
     Private trigger
-    Private bus As Model
+    Private bus As New Model(VehicleHash.Bus)
     Private last_veh As Vehicle
     Private veh_handle As Integer
     Private start_point As Vector3
@@ -269,7 +269,7 @@ Public Class Enumerator
                 End Try
                 ' 31 spawn attempts, each 10 above the player. A failed spawn or seat placement is
                 ' skipped so the loop goes on.
-                For x = 0 To 30
+                For x As Integer = 0 To 30
                     Try
                         Dim ped_model As New Model(CType(51789996, PedHash))
                         Dim ped = World.CreatePed(ped_model, Game.Player.Character.Position + New Vector3(0, 0, 10))
