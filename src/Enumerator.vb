@@ -150,9 +150,9 @@ Public Class Enumerator
         If game_mode_enabled = True Then
             ' Any exception here is swallowed, for example when the player has no last vehicle.
             Try
-                ' Vehicle speed scaled by 1.60934 * 2 and rounded with CInt; a speed of 20 gives
-                ' 64.37, stored as 64. Every speed check uses this scaled value.
-                current_speed = CInt(Game.Player.LastVehicle.Speed * 1.60934 * 2)
+                ' Vehicle speed in metres per second turned into MPH and rounded with CInt; a speed
+                ' of 20 gives 44.74, stored as 45. Every speed check uses this MPH value.
+                current_speed = CInt(Game.Player.LastVehicle.Speed * 2.23694)
                 ' Three stages: no bomb yet, roll for one on entering a bus; bomb but not armed,
                 ' wait for speed; armed, run the live checks.
                 If rand_bomb_on_bus Then
@@ -318,14 +318,13 @@ Public Class Enumerator
             If current_speed < min_speed Then
                 ' Speed is read again before exploding, so both this reading and current_speed
                 ' from the start of the tick must be below min_speed.
-                Dim temp As Integer = CInt(Game.Player.LastVehicle.Speed * 1.60934 * 2)
+                Dim temp As Integer = CInt(Game.Player.LastVehicle.Speed * 2.23694)
                 If temp < min_speed Then
                     play_death()
                 End If
             Else
-                ' Shown distance is the distance travelled minus 3000, so it stays negative below
-                ' 3000; 1200 travelled shows -1800.
-                UI.ShowSubtitle("There is a bomb on the BUS!" + Chr(13) + "Stay above 50! Distance to Defuse: " + CInt(World.GetDistance(start_point, Game.Player.Character.Position) - 3000).ToString + Chr(13) + "MPH: " + current_speed.ToString, 0)
+                ' Shown distance is what is left of max_dist; 1200 travelled shows 1800.
+                UI.ShowSubtitle("There is a bomb on the BUS!" + Chr(13) + "Stay above 50! Distance to Defuse: " + CInt(max_dist - World.GetDistance(start_point, Game.Player.Character.Position)).ToString + Chr(13) + "MPH: " + current_speed.ToString, 0)
             End If
         End If
 

@@ -1,7 +1,7 @@
 ' Each test starts the script in the stand-in host, from a game folder of its own, and reads what it showed and played.
 Public Class EnumeratorTests
     ' Turns the mode on, boards a bus (whose bomb WelneNo.ini makes sure of) and arms it at a scaled speed of 51.
-    Private Const armed = "tick,down ShiftKey,tick,down OemPeriod,enter Bus,tick,speed 16,tick"
+    Private Const armed = "tick,down ShiftKey,tick,down OemPeriod,enter Bus,tick,speed 23,tick"
     Private Const bomb_subtitle = "subtitle: There is a bomb on the BUS!"
 
     Private Function run_host(always_bomb As Boolean, commands As String) As String()
@@ -36,7 +36,7 @@ Public Class EnumeratorTests
 
     <Fact>
     Sub shift_period_toggles_the_mode_and_off_drops_a_pending_bomb()
-        Dim lines = run_host(True, "tick,down OemPeriod,down ShiftKey,tick,down OemPeriod,enter Bus,tick,down OemPeriod,down OemPeriod,speed 16,tick")
+        Dim lines = run_host(True, "tick,down OemPeriod,down ShiftKey,tick,down OemPeriod,enter Bus,tick,down OemPeriod,down OemPeriod,speed 23,tick")
         Assert.Equal({"True", "False", "True"}, lines.Where(Function(l) l.StartsWith("subtitle: Random BOMB ON BUS Enabled: ")).Select(Function(l) l.Substring(38)))
         Assert.Equal(6, lines.Count(Function(l) l.StartsWith("stop ")))
         Assert.DoesNotContain(lines, Function(l) l.StartsWith("play ") AndAlso l.Contains("Speed_Music"))
@@ -44,14 +44,14 @@ Public Class EnumeratorTests
 
     <Fact>
     Sub only_a_bus_gets_a_bomb_and_only_once()
-        Dim lines = run_host(True, "tick,down ShiftKey,tick,down OemPeriod,enter 7,tick,speed 16,tick,enter Bus,tick,speed 16,tick,pos 0 3001 0,tick,pos 0 0 0,tick,tick")
+        Dim lines = run_host(True, "tick,down ShiftKey,tick,down OemPeriod,enter 7,tick,speed 23,tick,enter Bus,tick,speed 23,tick,pos 0 3001 0,tick,pos 0 0 0,tick,tick")
         Assert.DoesNotContain(lines, Function(l) l.Contains(" set into vehicle 1, "))
         Assert.Equal(31, lines.Count(Function(l) l.EndsWith(" set into vehicle 2, seat Any")))
     End Sub
 
     <Fact>
     Sub arms_above_50_with_music_and_passengers()
-        Dim lines = run_host(True, "tick,down ShiftKey,tick,down OemPeriod,enter Bus,tick,speed 15.54,tick,speed 16,tick")
+        Dim lines = run_host(True, "tick,down ShiftKey,tick,down OemPeriod,enter Bus,tick,speed 22.36,tick,speed 23,tick")
         Assert.Contains(lines, Function(l) l.StartsWith("play ") AndAlso l.Contains("Speed_Music") AndAlso l.EndsWith("(loop)"))
         Assert.Contains(lines, Function(l) l.StartsWith("play ") AndAlso l.Contains("Speed_OhNo"))
         Assert.Equal(31, lines.Count(Function(l) l.EndsWith(" set into vehicle 1, seat Any")))
@@ -59,14 +59,14 @@ Public Class EnumeratorTests
     End Sub
 
     <Fact>
-    Sub live_subtitle_shows_distance_less_3000_and_speed()
+    Sub live_subtitle_shows_distance_left_to_3000_and_speed()
         Dim lines = run_host(True, armed & ",pos 0 1200 0,tick")
-        Assert.Equal(bomb_subtitle & " | Stay above 50! Distance to Defuse: -1800 | MPH: 51", lines.Last())
+        Assert.Equal(bomb_subtitle & " | Stay above 50! Distance to Defuse: 1800 | MPH: 51", lines.Last())
     End Sub
 
     <Fact>
     Sub below_50_explodes_the_bus_and_resets()
-        Dim lines = run_host(True, armed & ",speed 15.54,tick,speed 10,tick,speed 16,tick")
+        Dim lines = run_host(True, armed & ",speed 22.36,tick,speed 10,tick,speed 23,tick")
         Dim boom = Array.IndexOf(lines, "native: EXPLODE_VEHICLE(vehicle 1, True, False)")
         Assert.True(boom > 0)
         Assert.EndsWith("MPH: 50", lines(boom - 1))
@@ -93,7 +93,7 @@ Public Class EnumeratorTests
     <Fact>
     Sub past_3000_defuses_pays_and_resets()
         Dim lines = run_host(True, armed & ",pos 0 3001 0,tick,tick")
-        Assert.Equal(bomb_subtitle & " | Stay above 50! Distance to Defuse: 1 | MPH: 51", lines(lines.Length - 10))
+        Assert.Equal(bomb_subtitle & " | Stay above 50! Distance to Defuse: -1 | MPH: 51", lines(lines.Length - 10))
         Assert.Equal("subtitle: You successfully defused the bomb and you got the bombers nest egg! $1.7 Milli... errr $10,000 ;)", lines(lines.Length - 9))
         Assert.Equal({"money: 10000", "wanted level: 0"}, lines.Skip(lines.Length - 8).Take(2))
         Assert.Matches("^play .*Speed_Disarmed[/\\][ab]\.mp3$", lines.Last())
