@@ -318,8 +318,7 @@ Public Class Enumerator
             If current_speed < min_speed Then
                 ' Speed is read again before exploding, so both this reading and current_speed
                 ' from the start of the tick must be below min_speed.
-                Dim temp As Integer = CInt(Game.Player.LastVehicle.Speed * 2.23694)
-                If temp < min_speed Then
+                If CInt(Game.Player.LastVehicle.Speed * 2.23694) < min_speed Then
                     play_death()
                 End If
             Else
