@@ -323,7 +323,7 @@ Public Class Enumerator
                 End If
             Else
                 ' Shown distance is what is left of max_dist; 1200 travelled shows 1800.
-                UI.ShowSubtitle("There is a bomb on the BUS!" + Chr(13) + "Stay above 50! Distance to Defuse: " + CInt(max_dist - World.GetDistance(start_point, Game.Player.Character.Position)).ToString + Chr(13) + "MPH: " + current_speed.ToString, 0)
+                UI.ShowSubtitle("There is a bomb on the BUS!" + vbCr + "Stay above 50! Distance to Defuse: " + CInt(max_dist - World.GetDistance(start_point, Game.Player.Character.Position)).ToString + vbCr + "MPH: " + current_speed.ToString, 0)
             End If
         End If
 
