@@ -63,8 +63,7 @@ Public Class Enumerator
         Catch
         End Try
     End Sub
-    Sub lod()
-        'lod
+    Sub load_tracks()
         musicx.settings.autoStart = False
         ohnox.settings.autoStart = False
         deathsx.settings.autoStart = False
@@ -122,7 +121,7 @@ Public Class Enumerator
             End Try
         End Try
     End Sub
-    Function rb() As Boolean
+    Function random_bool() As Boolean
         Dim random = New Random
         ' Next(0, 2) returns 0 or 1, so this is a 50/50 roll.
         If random.Next(0, 2) > 0 Then
@@ -132,12 +131,12 @@ Public Class Enumerator
         End If
     End Function
     Sub Ontick(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Tick
-        ' The first tick only loads config, audio lists and players, then returns. If lod throws,
-        ' got_data stays False and the load is retried next tick.
+        ' The first tick only loads config, audio lists and players, then returns. If load_tracks
+        ' throws, got_data stays False and the load is retried next tick.
         If got_data = False Then
             configX.get_always()
             scan_audio()
-            lod()
+            load_tracks()
             got_data = True
             Exit Sub
         End If
@@ -194,12 +193,12 @@ Public Class Enumerator
                     Try
                         disarmedx.controls.stop()
                     Catch : End Try
-                    ' Turning off resets the origin and both stage flags, and lod picks fresh
-                    ' tracks.
+                    ' Turning off resets the origin and both stage flags, and load_tracks picks
+                    ' fresh tracks.
                     start_point = New Vector3
                     rand_bomb_on_bus = False
                     trigger = False
-                    lod()
+                    load_tracks()
                 Else
                     Try
                         ' The enabled cue is skipped when the player is already in a bus model.
@@ -220,12 +219,12 @@ Public Class Enumerator
                     If veh_handle <> Game.Player.Character.CurrentVehicle.Handle Then
                         veh_handle = Game.Player.Character.CurrentVehicle.Handle
                         last_veh = Game.Player.Character.CurrentVehicle
-                        rand_bomb_on_bus = rb()
+                        rand_bomb_on_bus = random_bool()
                         If configX.bus_always_has_bomb Then
                             rand_bomb_on_bus = True
                         End If
                         If rand_bomb_on_bus Then
-                            lod()
+                            load_tracks()
                         End If
                     End If
                 End If
