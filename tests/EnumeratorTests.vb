@@ -1,6 +1,6 @@
 ' Each test starts the script in the stand-in host, from a game folder of its own, and reads what it showed and played.
 Public Class EnumeratorTests
-    ' Turns the mode on, boards a bus (whose bomb WelneNo.ini makes sure of) and arms it at a scaled speed of 51.
+    ' Turns the mode on, boards a bus (whose bomb WelneNo.ini makes sure of) and arms it at 51 MPH.
     Private Const armed = "tick,down ShiftKey,tick,down OemPeriod,enter Bus,tick,speed 23,tick"
     Private Const bomb_subtitle = "subtitle: There is a bomb on the BUS!"
 
